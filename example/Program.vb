@@ -27,6 +27,10 @@ Module Program
             For Each job In args.Skip(1)
                 Select Case job
                     Case "ShuiZhunJiSuan" : 水准计算.ShuiZhunJiSuan()
+                    Case "point" : CadNet.point()
+                    Case "pointcs" : CadNet.pointcs()
+                    Case "GetAcadApp" : CadNet.GetAcadApp()
+                    Case "AddLine" : CadNet.AddLine()
                     Case Else : Throw New ArgumentException("Unknown command: " & job)
                 End Select
             Next
