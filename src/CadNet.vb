@@ -103,10 +103,10 @@ Public Class CadNet
                 Exit Sub
             End If
 
-            WksAc.Range(app.Cells(1, 1), app.Cells(1, 1)).Value = "x"
-            WksAc.Range(app.Cells(1, 3), app.Cells(1, 3)).Value = "y"
-            WksAc.Range(app.Cells(1, 2), app.Cells(1, 2)).Value = "z"
-            WksAc.Range(app.Cells(1, 4), app.Cells(1, 4)).Value = "Index"
+            WksAc.Range(app.Cells(1, 1), app.Cells(1, 1)).Value = "Index"
+            WksAc.Range(app.Cells(1, 3), app.Cells(1, 3)).Value = "x"
+            WksAc.Range(app.Cells(1, 2), app.Cells(1, 2)).Value = "y"
+            WksAc.Range(app.Cells(1, 4), app.Cells(1, 4)).Value = "z"
 
             i = WksAc.Range(app.Cells(65536, 4), app.Cells(65536, 4)).End(3).Row
             ' u restarts at 1 each run, even when rows follow earlier ones.

@@ -161,11 +161,12 @@ Partial Public Class 水准计算
                     For KKK = 1 To XMax
 
                         备注 = ""
-                        ' r is the last row that has a point name and c1 is the last row that
+                        ' r is the last row that has a point name or an elevation, so a point
+                        ' with an empty name is not written over, and c1 is the last row that
                         ' has a height of instrument, which is the current setup. Ordinary
                         ' points get no height, so c1 can sit above r. New rows always go at r
                         ' + 1.
-                        r = MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row
+                        r = Math.Max(MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row, MySheet1.Range(ExcelApp.Cells(65536, 高程列), ExcelApp.Cells(65536, 高程列)).End(3).Row)
                         c1 = MySheet1.Range(ExcelApp.Cells(65536, 视线高列), ExcelApp.Cells(65536, 视线高列)).End(3).Row
                         ' The staff reading at this point would be the current height of
                         ' instrument minus its elevation (column 14). Below 最小读数 the point is
@@ -273,7 +274,7 @@ Partial Public Class 水准计算
 
                         ElseIf MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value < 最大读数 Then
 
-                            r = MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row
+                            r = Math.Max(MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row, MySheet1.Range(ExcelApp.Cells(65536, 高程列), ExcelApp.Cells(65536, 高程列)).End(3).Row)
                             c1 = MySheet1.Range(ExcelApp.Cells(65536, 视线高列), ExcelApp.Cells(65536, 视线高列)).End(3).Row
                             ' The naming and remark rules are the same as in the first branch.
                             With ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258))
@@ -412,7 +413,7 @@ Partial Public Class 水准计算
                     ' to 闭合差上限. Rnd is in [0, 1), so the expression lies in (−5, 5] and Int
                     ' floors it. Rnd 0.37 gives 1, and Rnd 0.95 gives −4.5, which floors to
                     ' −5.
-                    r = MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row
+                    r = Math.Max(MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row, MySheet1.Range(ExcelApp.Cells(65536, 高程列), ExcelApp.Cells(65536, 高程列)).End(3).Row)
                     c1 = MySheet1.Range(ExcelApp.Cells(65536, 视线高列), ExcelApp.Cells(65536, 视线高列)).End(3).Row
                     ' The run closes on the end benchmark elevation in M9 (row 9, column 13)
                     ' using the same three cases and turning point rules as the points above.
@@ -440,7 +441,7 @@ Partial Public Class 水准计算
 
                     ElseIf MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(9, 13), ExcelApp.Cells(9, 13)).Value < 最大读数 Then
 
-                        r = MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row
+                        r = Math.Max(MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row, MySheet1.Range(ExcelApp.Cells(65536, 高程列), ExcelApp.Cells(65536, 高程列)).End(3).Row)
                         c1 = MySheet1.Range(ExcelApp.Cells(65536, 视线高列), ExcelApp.Cells(65536, 视线高列)).End(3).Row
                         MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value = MySheet1.Range(ExcelApp.Cells(9, 13), ExcelApp.Cells(9, 13)).Value + 闭合差 / 1000
                         MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value, StringLookup.StringTable.Vqo72MphS7(298))
@@ -543,7 +544,7 @@ Partial Public Class 水准计算
                     ' The loop walks the current Selection, so it depends on the Select just
                     ' before it. Blank cells are skipped.
                     For Each 单元格 In ExcelApp.Selection
-                        If 单元格.Value <> "" Then 单元格 = 单元格.Value * 1000
+                        If CStr(单元格.Value) <> "" Then 单元格.Value = 单元格.Value * 1000
                     Next
                     ' When intermediate sights and foresights share a column, it is converted
                     ' only once. A second pass would multiply it by a million.
@@ -551,18 +552,18 @@ Partial Public Class 水准计算
                         ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(起始行, 中视列), ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(r + 1, 中视列)).Select()
                         ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3180)
                         For Each 单元格 In ExcelApp.Selection
-                            If 单元格.Value <> "" Then 单元格 = 单元格.Value * 1000
+                            If CStr(单元格.Value) <> "" Then 单元格.Value = 单元格.Value * 1000
                         Next
                     Else
                         ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(起始行, 中视列), ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(r + 1, 中视列)).Select()
                         ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3180)
                         For Each 单元格 In ExcelApp.Selection
-                            If 单元格.Value <> "" Then 单元格 = 单元格.Value * 1000
+                            If CStr(单元格.Value) <> "" Then 单元格.Value = 单元格.Value * 1000
                         Next
                         ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(起始行, 前视列), ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(r + 1, 前视列)).Select()
                         ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3180)
                         For Each 单元格 In ExcelApp.Selection
-                            If 单元格.Value <> "" Then 单元格 = 单元格.Value * 1000
+                            If CStr(单元格.Value) <> "" Then 单元格.Value = 单元格.Value * 1000
                         Next
                     End If
                 End If

@@ -58,7 +58,7 @@ Public Class CadNetTests
 
         Run(AddressOf CadNet.pointcs, "1,2,3" & vbLf & "4,5,6" & vbLf)
 
-        Assert.Equal(New Object() {"x", "z", "y", "Index"}, Values(sheet, "A1", "B1", "C1", "D1"))
+        Assert.Equal(New Object() {"Index", "y", "x", "z"}, Values(sheet, "A1", "B1", "C1", "D1"))
         Assert.Equal(New Object() {1.0, 2.0, 1.0, 3.0}, Values(sheet, "A2", "B2", "C2", "D2"))
         Assert.Equal(New Object() {2.0, 5.0, 4.0, 6.0}, Values(sheet, "A3", "B3", "C3", "D3"))
         Assert.Null(sheet.Range("A4").Value)
