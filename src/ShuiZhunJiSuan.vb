@@ -7,7 +7,7 @@ Partial Public Class 水准计算
 
         Dim ExcelApp As Excel.Application = AddInAccessors.AddInAccessor.ThisAddIn.Application
         Dim app As Excel.Workbook = ExcelApp.ActiveWorkbook
-        Dim MySheet1 As Excel.Worksheet = app.Sheets(StringLookup.StringTable.Vqo72MphS7(2258))
+        Dim MySheet1 As Excel.Worksheet = app.Sheets(StringLookup.StringTable.GetString(2258))
 
         ' Output layout by column number. 高程列 and 已知高程列 are both 7, so benchmark elevations
         ' and computed elevations share a column. Each value is converted with Val below and
@@ -23,7 +23,7 @@ Partial Public Class 水准计算
         Dim 偏差列 As Object = 9
         Dim 已知高程列 As Object = 7
         Dim 起始行 As Object = 10
-        Dim 末列 As Object = StringLookup.StringTable.Vqo72MphS7(2268)
+        Dim 末列 As Object = StringLookup.StringTable.GetString(2268)
 
         Dim XMax As Integer, KKK As Integer
         Dim r As Integer, c1 As Integer
@@ -46,31 +46,31 @@ Partial Public Class 水准计算
         ' Any setting that is zero shows a message and ends the command with nothing written.
         ' The button the user clicks is not checked.
         If 点号列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2274), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2274), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 备注列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2310), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2310), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 视线高列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2334), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2334), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 后视列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2362), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2362), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 中视列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2388), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2388), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 前视列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2414), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2414), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 高程列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2440), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2440), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 设计高程列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2470), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2470), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 偏差列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2500), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2500), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 已知高程列 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2526), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2526), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 起始行 = 0 Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2556), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2556), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf 末列 = "" Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2582), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2582), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         ElseIf (点号列 > 10 And 点号列 < 16) Or (备注列 > 10 And 备注列 < 16) Or (视线高列 > 10 And 视线高列 < 16) Or (后视列 > 10 And 后视列 < 16) Or (中视列 > 10 And 中视列 < 16) Or (前视列 > 10 And 前视列 < 16) Or (高程列 > 10 And 高程列 < 16) Or (设计高程列 > 10 And 设计高程列 < 16) Or (偏差列 > 10 And 偏差列 < 16) Or (已知高程列 > 10 And 已知高程列 < 16) Then
-            MsgBox(StringLookup.StringTable.Vqo72MphS7(2608), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+            MsgBox(StringLookup.StringTable.GetString(2608), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
         Else
 
             ' Readings are limited to 0.5–3.5 m, and the closure to −5..5 mm (it is divided by
@@ -81,7 +81,7 @@ Partial Public Class 水准计算
             Dim 闭合差下限 As Object = -5
             Dim 高差上限 As Object = 0.01
             Dim 高差下限 As Object = -0.01
-            Dim 转点前缀 As Object = StringLookup.StringTable.Vqo72MphS7(2658)
+            Dim 转点前缀 As Object = StringLookup.StringTable.GetString(2658)
             ' 偏差单位 1 writes deviations as given. Any other value multiplies them by 1000.
             Dim 偏差单位 As Object = 0
             Dim 桩号前缀 As Object = ""
@@ -101,11 +101,11 @@ Partial Public Class 水准计算
             Dim 读数单位 As Object = 1
 
             If 最大读数 = 0 Then
-                MsgBox(StringLookup.StringTable.Vqo72MphS7(2666), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+                MsgBox(StringLookup.StringTable.GetString(2666), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
             ElseIf 最小读数 = 0 Then
-                MsgBox(StringLookup.StringTable.Vqo72MphS7(2700), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2298))
+                MsgBox(StringLookup.StringTable.GetString(2700), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2298))
             ElseIf 最大读数 - 最小读数 < 0.5 Then
-                MsgBox(StringLookup.StringTable.Vqo72MphS7(2734), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.Vqo72MphS7(2822))
+                MsgBox(StringLookup.StringTable.GetString(2734), MsgBoxStyle.OkCancel + MsgBoxStyle.Information, StringLookup.StringTable.GetString(2822))
             Else
 
                 '########首先避免出现重复计算，导致数据紊乱
@@ -117,17 +117,17 @@ Partial Public Class 水准计算
                 ' down to row 65536 is cleared because the row lookups later walk up from row
                 ' 65536; leftovers from a previous run would make them start below the old
                 ' table.
-                MySheet1.Range(StringLookup.StringTable.Vqo72MphS7(2834) & 起始行 & StringLookup.StringTable.Vqo72MphS7(2840) & 末列 & 65536).Value = ""
+                MySheet1.Range(StringLookup.StringTable.GetString(2834) & 起始行 & StringLookup.StringTable.GetString(2840) & 末列 & 65536).Value = ""
                 ' The design elevation and deviation columns are cleared on their own because
                 ' they can lie outside the block cleared above.
                 MySheet1.Range(ExcelApp.Cells(起始行, 设计高程列), ExcelApp.Cells(65536, 设计高程列)).Value = ""
                 MySheet1.Range(ExcelApp.Cells(起始行, 偏差列), ExcelApp.Cells(65536, 偏差列)).Value = ""
-                ExcelApp.StatusBar = StringLookup.StringTable.Vqo72MphS7(2846)
-                MySheet1.Range(StringLookup.StringTable.Vqo72MphS7(2834) & 起始行 & StringLookup.StringTable.Vqo72MphS7(2840) & 末列 & 300).Select()
+                ExcelApp.StatusBar = StringLookup.StringTable.GetString(2846)
+                MySheet1.Range(StringLookup.StringTable.GetString(2834) & 起始行 & StringLookup.StringTable.GetString(2840) & 末列 & 300).Select()
 
                 ' Old borders are removed from the start row to row 300. New borders are
                 ' applied later only to the rows actually filled.
-                With MySheet1.Range(StringLookup.StringTable.Vqo72MphS7(2834) & 起始行 & StringLookup.StringTable.Vqo72MphS7(2840) & 末列 & 300)
+                With MySheet1.Range(StringLookup.StringTable.GetString(2834) & 起始行 & StringLookup.StringTable.GetString(2840) & 末列 & 300)
                     .Borders(Excel.XlBordersIndex.xlDiagonalDown).LineStyle = Excel.XlLineStyle.xlLineStyleNone
                     .Borders(Excel.XlBordersIndex.xlDiagonalUp).LineStyle = Excel.XlLineStyle.xlLineStyleNone
                     .Borders(Excel.XlBordersIndex.xlEdgeLeft).LineStyle = Excel.XlLineStyle.xlLineStyleNone
@@ -138,13 +138,13 @@ Partial Public Class 水准计算
                     .Borders(Excel.XlBordersIndex.xlInsideVertical).LineStyle = Excel.XlLineStyle.xlLineStyleNone
                 End With
 
-                With ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258))
+                With ExcelApp.Sheets(StringLookup.StringTable.GetString(2258))
                     ' The run starts from the benchmark name in L8 and its elevation in M8.
                     MySheet1.Range(ExcelApp.Cells(起始行, 点号列), ExcelApp.Cells(起始行, 点号列)).Value = MySheet1.Range(ExcelApp.Cells(8, 12), ExcelApp.Cells(8, 12)).Value
                     MySheet1.Range(ExcelApp.Cells(起始行, 已知高程列), ExcelApp.Cells(起始行, 已知高程列)).Value = MySheet1.Range(ExcelApp.Cells(8, 13), ExcelApp.Cells(8, 13)).Value
                     ' Rnd() is in [0, 1), so the first backsight lies in (最小读数, 最大读数]. Rnd
                     ' 0.25 gives 3.5 − 0.75 = 2.75.
-                    MySheet1.Range(ExcelApp.Cells(起始行, 后视列), ExcelApp.Cells(起始行, 后视列)).Value = Format(Rnd() * (最小读数 - 最大读数) + 最大读数, StringLookup.StringTable.Vqo72MphS7(298))
+                    MySheet1.Range(ExcelApp.Cells(起始行, 后视列), ExcelApp.Cells(起始行, 后视列)).Value = Format(Rnd() * (最小读数 - 最大读数) + 最大读数, StringLookup.StringTable.GetString(298))
                     ' The backsight is read back from the cell, so the height of instrument
                     ' uses the figure written by Format rather than the raw random value.
                     ' Known elevation 100.000 plus 2.750 gives 102.750.
@@ -153,7 +153,7 @@ Partial Public Class 水准计算
                     ' XMax is the count of non-empty cells in the input range. The loop reads
                     ' rows 11 to 10 + XMax, so the input list must start at row 11 with no
                     ' blank rows inside it, or later entries are skipped.
-                    XMax = CInt(ExcelApp.WorksheetFunction.CountA(MySheet1.Range(StringLookup.StringTable.Vqo72MphS7(2888))))
+                    XMax = CInt(ExcelApp.WorksheetFunction.CountA(MySheet1.Range(StringLookup.StringTable.GetString(2888))))
 
                     转点序号 = 1
                     ' Input row 10 + KKK holds the name or station in column 11, the offset in
@@ -186,8 +186,8 @@ Partial Public Class 水准计算
                                 ' stay unique across the whole run, including those near the
                                 ' end benchmark.
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 转点前缀 & 转点序号
-                                MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value = Format((最大读数 - 0.5 - 最大读数) * Rnd() + 最大读数, StringLookup.StringTable.Vqo72MphS7(298))
-                                MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format((最小读数 - (最小读数 + 0.5)) * Rnd() + (最小读数 + 0.5), StringLookup.StringTable.Vqo72MphS7(298))
+                                MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value = Format((最大读数 - 0.5 - 最大读数) * Rnd() + 最大读数, StringLookup.StringTable.GetString(298))
+                                MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format((最小读数 - (最小读数 + 0.5)) * Rnd() + (最小读数 + 0.5), StringLookup.StringTable.GetString(298))
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 视线高列), ExcelApp.Cells(r + 1, 视线高列)).Value = MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value + MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value
                                 If 计算转点高程 = 1 Then
                                     ' The turning point elevation uses the height before this
@@ -202,7 +202,7 @@ Partial Public Class 水准计算
                                 转点序号 = 转点序号 + 1
                             Loop
 
-                            With ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258))
+                            With ExcelApp.Sheets(StringLookup.StringTable.GetString(2258))
                                 ' A numeric station name in column 11 is formatted with 桩号前缀,
                                 ' and its remark comes from the offset in column 12.
                                 ' Non-numeric or empty names are copied unchanged, and the
@@ -215,28 +215,28 @@ Partial Public Class 水准计算
                                             ' 25 / 25 = 1 takes the whole-number format, while
                                             ' 25.5 / 25 = 1.02 takes the other one.
                                             If MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value / Int(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value) = 1 Then
-                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.Vqo72MphS7(2908))
+                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.GetString(2908))
                                             Else
-                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.Vqo72MphS7(2924))
+                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.GetString(2924))
                                             End If
                                             ' The sign of the offset picks which text goes
                                             ' before its absolute value, and an offset of
                                             ' exactly zero gets its own fixed text.
                                             If MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value < 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             ElseIf MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value > 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             Else
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2980)
+                                                备注 = StringLookup.StringTable.GetString(2980)
                                             End If
                                         Else
-                                            点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.Vqo72MphS7(2924))
+                                            点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.GetString(2924))
                                             If MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value < 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             ElseIf MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value > 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             Else
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2980)
+                                                备注 = StringLookup.StringTable.GetString(2980)
                                             End If
                                         End If
                                     Else
@@ -249,7 +249,7 @@ Partial Public Class 水准计算
                             ' When the name and remark columns coincide, both go into one cell
                             ' joined by a separator.
                             If 点号列 = 备注列 Then
-                                MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 点名 & StringLookup.StringTable.Vqo72MphS7(2988) & 备注
+                                MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 点名 & StringLookup.StringTable.GetString(2988) & 备注
                             Else
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 点名
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 备注列), ExcelApp.Cells(r + 1, 备注列)).Value = 备注
@@ -270,37 +270,37 @@ Partial Public Class 水准计算
                             ' Row r is the last turning point here, because the loop always
                             ' runs at least once and leaves r on the height column, so its
                             ' height gives the intermediate sight.
-                            MySheet1.Range(ExcelApp.Cells(r + 1, 中视列), ExcelApp.Cells(r + 1, 中视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(r, 视线高列), ExcelApp.Cells(r, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value, StringLookup.StringTable.Vqo72MphS7(298))
+                            MySheet1.Range(ExcelApp.Cells(r + 1, 中视列), ExcelApp.Cells(r + 1, 中视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(r, 视线高列), ExcelApp.Cells(r, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value, StringLookup.StringTable.GetString(298))
 
                         ElseIf MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value < 最大读数 Then
 
                             r = Math.Max(MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row, MySheet1.Range(ExcelApp.Cells(65536, 高程列), ExcelApp.Cells(65536, 高程列)).End(3).Row)
                             c1 = MySheet1.Range(ExcelApp.Cells(65536, 视线高列), ExcelApp.Cells(65536, 视线高列)).End(3).Row
                             ' The naming and remark rules are the same as in the first branch.
-                            With ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258))
+                            With ExcelApp.Sheets(StringLookup.StringTable.GetString(2258))
                                 If CStr(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value) <> "" Then
                                     If IsNumeric(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value) Then
                                         If Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value) > 1 Then
                                             If MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value / Int(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value) = 1 Then
-                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.Vqo72MphS7(2908))
+                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.GetString(2908))
                                             Else
-                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.Vqo72MphS7(2924))
+                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.GetString(2924))
                                             End If
                                             If MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value < 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             ElseIf MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value > 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             Else
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2980)
+                                                备注 = StringLookup.StringTable.GetString(2980)
                                             End If
                                         Else
-                                            点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.Vqo72MphS7(2924))
+                                            点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.GetString(2924))
                                             If MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value < 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             ElseIf MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value > 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             Else
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2980)
+                                                备注 = StringLookup.StringTable.GetString(2980)
                                             End If
                                         End If
                                     Else
@@ -311,7 +311,7 @@ Partial Public Class 水准计算
                                 End If
                             End With
                             If 点号列 = 备注列 Then
-                                MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 点名 & StringLookup.StringTable.Vqo72MphS7(2988) & 备注
+                                MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 点名 & StringLookup.StringTable.GetString(2988) & 备注
                             Else
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 点名
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 备注列), ExcelApp.Cells(r + 1, 备注列)).Value = 备注
@@ -328,7 +328,7 @@ Partial Public Class 水准计算
                             ' No turning point was added in this branch, so row r may be a
                             ' plain point with no height. The intermediate sight uses the
                             ' setup row c1 instead.
-                            MySheet1.Range(ExcelApp.Cells(r + 1, 中视列), ExcelApp.Cells(r + 1, 中视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value, StringLookup.StringTable.Vqo72MphS7(298))
+                            MySheet1.Range(ExcelApp.Cells(r + 1, 中视列), ExcelApp.Cells(r + 1, 中视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value, StringLookup.StringTable.GetString(298))
 
                         Else
 
@@ -340,8 +340,8 @@ Partial Public Class 水准计算
                             ' at 99.450 and a reading of 2.150.
                             Do While MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value >= 最大读数
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 转点前缀 & 转点序号
-                                MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value = Format((最小读数 - (最小读数 + 0.5)) * Rnd() + (最小读数 + 0.5), StringLookup.StringTable.Vqo72MphS7(298))
-                                MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format((最大读数 - 0.5 - 最大读数) * Rnd() + 最大读数, StringLookup.StringTable.Vqo72MphS7(298))
+                                MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value = Format((最小读数 - (最小读数 + 0.5)) * Rnd() + (最小读数 + 0.5), StringLookup.StringTable.GetString(298))
+                                MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format((最大读数 - 0.5 - 最大读数) * Rnd() + 最大读数, StringLookup.StringTable.GetString(298))
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 视线高列), ExcelApp.Cells(r + 1, 视线高列)).Value = MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value + MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value
                                 If 计算转点高程 = 1 Then
                                     MySheet1.Range(ExcelApp.Cells(r + 1, 高程列), ExcelApp.Cells(r + 1, 高程列)).Value = MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value
@@ -352,30 +352,30 @@ Partial Public Class 水准计算
                             Loop
 
                             ' The naming and remark rules are the same as in the first branch.
-                            With ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258))
+                            With ExcelApp.Sheets(StringLookup.StringTable.GetString(2258))
                                 If CStr(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value) <> "" Then
                                     If IsNumeric(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value) Then
                                         If Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value) > 1 Then
                                             If MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value / Int(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value) = 1 Then
-                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.Vqo72MphS7(2908))
+                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.GetString(2908))
                                             Else
-                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.Vqo72MphS7(2924))
+                                                点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.GetString(2924))
                                             End If
                                             If MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value < 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             ElseIf MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value > 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             Else
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2980)
+                                                备注 = StringLookup.StringTable.GetString(2980)
                                             End If
                                         Else
-                                            点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.Vqo72MphS7(2924))
+                                            点名 = 桩号前缀 & Format(MySheet1.Range(ExcelApp.Cells(10 + KKK, 11), ExcelApp.Cells(10 + KKK, 11)).Value, StringLookup.StringTable.GetString(2924))
                                             If MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value < 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2948) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             ElseIf MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value > 0 Then
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.Vqo72MphS7(2954)) & StringLookup.StringTable.Vqo72MphS7(2968)
+                                                备注 = StringLookup.StringTable.GetString(2974) & Format(Math.Abs(MySheet1.Range(ExcelApp.Cells(10 + KKK, 12), ExcelApp.Cells(10 + KKK, 12)).Value), StringLookup.StringTable.GetString(2954)) & StringLookup.StringTable.GetString(2968)
                                             Else
-                                                备注 = StringLookup.StringTable.Vqo72MphS7(2980)
+                                                备注 = StringLookup.StringTable.GetString(2980)
                                             End If
                                         End If
                                     Else
@@ -386,7 +386,7 @@ Partial Public Class 水准计算
                                 End If
                             End With
                             If 点号列 = 备注列 Then
-                                MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 点名 & StringLookup.StringTable.Vqo72MphS7(2988) & 备注
+                                MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 点名 & StringLookup.StringTable.GetString(2988) & 备注
                             Else
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 点名
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 备注列), ExcelApp.Cells(r + 1, 备注列)).Value = 备注
@@ -402,7 +402,7 @@ Partial Public Class 水准计算
                             MySheet1.Range(ExcelApp.Cells(r + 1, 高程列), ExcelApp.Cells(r + 1, 高程列)).Value = MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value
                             ' As in the first branch, the loop has run at least once, so row r
                             ' holds the new height of instrument.
-                            MySheet1.Range(ExcelApp.Cells(r + 1, 中视列), ExcelApp.Cells(r + 1, 中视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(r, 视线高列), ExcelApp.Cells(r, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value, StringLookup.StringTable.Vqo72MphS7(298))
+                            MySheet1.Range(ExcelApp.Cells(r + 1, 中视列), ExcelApp.Cells(r + 1, 中视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(r, 视线高列), ExcelApp.Cells(r, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(10 + KKK, 14), ExcelApp.Cells(10 + KKK, 14)).Value, StringLookup.StringTable.GetString(298))
 
                         End If
 
@@ -421,8 +421,8 @@ Partial Public Class 水准计算
 
                         Do While MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(9, 13), ExcelApp.Cells(9, 13)).Value <= 最小读数
                             MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 转点前缀 & 转点序号
-                            MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value = Format((最大读数 - 0.5 - 最大读数) * Rnd() + 最大读数, StringLookup.StringTable.Vqo72MphS7(298))
-                            MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format((最小读数 - (最小读数 + 0.5)) * Rnd() + (最小读数 + 0.5), StringLookup.StringTable.Vqo72MphS7(298))
+                            MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value = Format((最大读数 - 0.5 - 最大读数) * Rnd() + 最大读数, StringLookup.StringTable.GetString(298))
+                            MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format((最小读数 - (最小读数 + 0.5)) * Rnd() + (最小读数 + 0.5), StringLookup.StringTable.GetString(298))
                             MySheet1.Range(ExcelApp.Cells(r + 1, 视线高列), ExcelApp.Cells(r + 1, 视线高列)).Value = MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value + MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value
                             If 计算转点高程 = 1 Then
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 高程列), ExcelApp.Cells(r + 1, 高程列)).Value = MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value
@@ -437,21 +437,21 @@ Partial Public Class 水准计算
                         ' closure 3 gives 98.503, and a height of 99.800 then gives a
                         ' foresight of 1.297.
                         MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value = MySheet1.Range(ExcelApp.Cells(9, 13), ExcelApp.Cells(9, 13)).Value + 闭合差 / 1000
-                        MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value, StringLookup.StringTable.Vqo72MphS7(298))
+                        MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value, StringLookup.StringTable.GetString(298))
 
                     ElseIf MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(9, 13), ExcelApp.Cells(9, 13)).Value < 最大读数 Then
 
                         r = Math.Max(MySheet1.Range(ExcelApp.Cells(65536, 点号列), ExcelApp.Cells(65536, 点号列)).End(3).Row, MySheet1.Range(ExcelApp.Cells(65536, 高程列), ExcelApp.Cells(65536, 高程列)).End(3).Row)
                         c1 = MySheet1.Range(ExcelApp.Cells(65536, 视线高列), ExcelApp.Cells(65536, 视线高列)).End(3).Row
                         MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value = MySheet1.Range(ExcelApp.Cells(9, 13), ExcelApp.Cells(9, 13)).Value + 闭合差 / 1000
-                        MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value, StringLookup.StringTable.Vqo72MphS7(298))
+                        MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value, StringLookup.StringTable.GetString(298))
 
                     Else
 
                         Do While MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(9, 13), ExcelApp.Cells(9, 13)).Value >= 最大读数
                             MySheet1.Range(ExcelApp.Cells(r + 1, 点号列), ExcelApp.Cells(r + 1, 点号列)).Value = 转点前缀 & 转点序号
-                            MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value = Format((最小读数 - (最小读数 + 0.5)) * Rnd() + (最小读数 + 0.5), StringLookup.StringTable.Vqo72MphS7(298))
-                            MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format((最大读数 - 0.5 - 最大读数) * Rnd() + 最大读数, StringLookup.StringTable.Vqo72MphS7(298))
+                            MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value = Format((最小读数 - (最小读数 + 0.5)) * Rnd() + (最小读数 + 0.5), StringLookup.StringTable.GetString(298))
+                            MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format((最大读数 - 0.5 - 最大读数) * Rnd() + 最大读数, StringLookup.StringTable.GetString(298))
                             MySheet1.Range(ExcelApp.Cells(r + 1, 视线高列), ExcelApp.Cells(r + 1, 视线高列)).Value = MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value + MySheet1.Range(ExcelApp.Cells(r + 1, 后视列), ExcelApp.Cells(r + 1, 后视列)).Value
                             If 计算转点高程 = 1 Then
                                 MySheet1.Range(ExcelApp.Cells(r + 1, 高程列), ExcelApp.Cells(r + 1, 高程列)).Value = MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value
@@ -461,7 +461,7 @@ Partial Public Class 水准计算
                             转点序号 = 转点序号 + 1
                         Loop
                         MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value = MySheet1.Range(ExcelApp.Cells(9, 13), ExcelApp.Cells(9, 13)).Value + 闭合差 / 1000
-                        MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value, StringLookup.StringTable.Vqo72MphS7(298))
+                        MySheet1.Range(ExcelApp.Cells(r + 1, 前视列), ExcelApp.Cells(r + 1, 前视列)).Value = Format(MySheet1.Range(ExcelApp.Cells(c1, 视线高列), ExcelApp.Cells(c1, 视线高列)).Value - MySheet1.Range(ExcelApp.Cells(r + 1, 已知高程列), ExcelApp.Cells(r + 1, 已知高程列)).Value, StringLookup.StringTable.GetString(298))
 
                     End If
 
@@ -479,11 +479,11 @@ Partial Public Class 水准计算
 
                 ' Row r + 1 is the closing benchmark row in all three closing cases, so
                 ' formatting stops there.
-                MySheet1.Range(StringLookup.StringTable.Vqo72MphS7(2834) & 起始行 & StringLookup.StringTable.Vqo72MphS7(2840) & 末列 & (r + 1)).Select()
-                With MySheet1.Range(StringLookup.StringTable.Vqo72MphS7(2834) & 起始行 & StringLookup.StringTable.Vqo72MphS7(2840) & 末列 & (r + 1))
+                MySheet1.Range(StringLookup.StringTable.GetString(2834) & 起始行 & StringLookup.StringTable.GetString(2840) & 末列 & (r + 1)).Select()
+                With MySheet1.Range(StringLookup.StringTable.GetString(2834) & 起始行 & StringLookup.StringTable.GetString(2840) & 末列 & (r + 1))
                     .HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                     .VerticalAlignment = Excel.XlVAlign.xlVAlignCenter
-                    .NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3008)
+                    .NumberFormatLocal = StringLookup.StringTable.GetString(3008)
                     .Borders(Excel.XlBordersIndex.xlDiagonalDown).LineStyle = Excel.XlLineStyle.xlLineStyleNone
                     .Borders(Excel.XlBordersIndex.xlDiagonalUp).LineStyle = Excel.XlLineStyle.xlLineStyleNone
                     ' The outer left, bottom and right edges are medium. The top edge and the
@@ -520,18 +520,18 @@ Partial Public Class 水准计算
                     End With
                 End With
 
-                ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(11, 14).Select()
+                ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(11, 14).Select()
 
                 ' The deviation column gets its own number format, which replaces the block
                 ' format for millimetre values.
                 If 偏差单位 = 1 Then
-                    ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(起始行, 偏差列), ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(r + 1, 偏差列)).Select()
-                    ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3008)
+                    ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(起始行, 偏差列), ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(r + 1, 偏差列)).Select()
+                    ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.GetString(3008)
                     ExcelApp.Selection.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                     ExcelApp.Selection.VerticalAlignment = Excel.XlVAlign.xlVAlignCenter
                 Else
-                    ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(起始行, 偏差列), ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(r + 1, 偏差列)).Select()
-                    ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3174)
+                    ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(起始行, 偏差列), ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(r + 1, 偏差列)).Select()
+                    ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.GetString(3174)
                     ExcelApp.Selection.HorizontalAlignment = Excel.XlHAlign.xlHAlignCenter
                     ExcelApp.Selection.VerticalAlignment = Excel.XlVAlign.xlVAlignCenter
                 End If
@@ -539,8 +539,8 @@ Partial Public Class 水准计算
                 ' The readings are rescaled only after every height and elevation has been
                 ' worked out in metres. Doing it earlier would mix units in the sums.
                 If 读数单位 <> 1 Then
-                    ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(起始行, 后视列), ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(r + 1, 后视列)).Select()
-                    ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3180)
+                    ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(起始行, 后视列), ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(r + 1, 后视列)).Select()
+                    ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.GetString(3180)
                     ' The loop walks the current Selection, so it depends on the Select just
                     ' before it. Blank cells are skipped.
                     For Each 单元格 In ExcelApp.Selection
@@ -549,19 +549,19 @@ Partial Public Class 水准计算
                     ' When intermediate sights and foresights share a column, it is converted
                     ' only once. A second pass would multiply it by a million.
                     If 中视列 = 前视列 Then
-                        ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(起始行, 中视列), ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(r + 1, 中视列)).Select()
-                        ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3180)
+                        ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(起始行, 中视列), ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(r + 1, 中视列)).Select()
+                        ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.GetString(3180)
                         For Each 单元格 In ExcelApp.Selection
                             If CStr(单元格.Value) <> "" Then 单元格.Value = 单元格.Value * 1000
                         Next
                     Else
-                        ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(起始行, 中视列), ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(r + 1, 中视列)).Select()
-                        ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3180)
+                        ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(起始行, 中视列), ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(r + 1, 中视列)).Select()
+                        ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.GetString(3180)
                         For Each 单元格 In ExcelApp.Selection
                             If CStr(单元格.Value) <> "" Then 单元格.Value = 单元格.Value * 1000
                         Next
-                        ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(起始行, 前视列), ExcelApp.Sheets(StringLookup.StringTable.Vqo72MphS7(2258)).Cells(r + 1, 前视列)).Select()
-                        ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.Vqo72MphS7(3180)
+                        ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Range(ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(起始行, 前视列), ExcelApp.Sheets(StringLookup.StringTable.GetString(2258)).Cells(r + 1, 前视列)).Select()
+                        ExcelApp.Selection.NumberFormatLocal = StringLookup.StringTable.GetString(3180)
                         For Each 单元格 In ExcelApp.Selection
                             If CStr(单元格.Value) <> "" Then 单元格.Value = 单元格.Value * 1000
                         Next

@@ -5,7 +5,7 @@ Namespace StringLookup
     ''' </summary>
     Public Class StringTable
 
-        Public Shared Function Vqo72MphS7(ByVal index As Integer) As String
+        Public Shared Function GetString(ByVal index As Integer) As String
             Throw New NotSupportedException("Text " & index & " of the add-in is hidden and is not in this source.")
         End Function
 
