@@ -41,12 +41,11 @@ Public Class CadNet
         Dim i As Integer
         Dim ax
 
-        Dim wkbk
+        Dim wks
 
-        For Each wkbk In app.Sheets
+        For Each wks In app.Sheets
 
-            Dim sheetName = wkbk.Name
-            If sheetName = "DigitizePoint" Then
+            If wks.Name = "DigitizePoint" Then
                 WksAc.Activate()
                 'get the instance of the running autocad
                 On Error Resume Next

@@ -6,8 +6,8 @@ Partial Public Class 水准计算
     Public Shared Sub ShuiZhunJiSuan()
 
         Dim ExcelApp As Excel.Application = AddInAccessors.AddInAccessor.ThisAddIn.Application
-        Dim app As Excel.Workbook = ExcelApp.ActiveWorkbook
-        Dim MySheet1 As Excel.Worksheet = app.Sheets(StringLookup.StringTable.GetString(2258))
+        Dim MyBook As Excel.Workbook = ExcelApp.ActiveWorkbook
+        Dim MySheet1 As Excel.Worksheet = MyBook.Sheets(StringLookup.StringTable.GetString(2258))
 
         ' Output layout by column number. 高程列 and 已知高程列 are both 7, so benchmark elevations
         ' and computed elevations share a column. Each value is converted with Val below and
