@@ -35,7 +35,7 @@ Public Class CadNet
         Dim WksAc As Excel.Worksheet
         ' The active workbook must contain a sheet named DigitizePoint; this lookup runs before
         ' error handling is switched on.
-        WksAc = CType(WbkAc.Sheets("DigitizePoint"), Excel.Worksheet)
+        WksAc = WbkAc.Sheets("DigitizePoint")
 
         Dim u As Integer
         Dim i As Integer
@@ -84,7 +84,7 @@ Public Class CadNet
         Dim WbkAc As Excel.Workbook
         WbkAc = app.ActiveWorkbook
         Dim WksAc As Excel.Worksheet
-        WksAc = CType(WbkAc.ActiveSheet, Excel.Worksheet)
+        WksAc = WbkAc.ActiveSheet
         WksAc.Activate()
         'get the instance of the running autocad
         On Error Resume Next

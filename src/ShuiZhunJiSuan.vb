@@ -153,7 +153,7 @@ Partial Public Class 水准计算
                     ' XMax is the count of non-empty cells in the input range. The loop reads
                     ' rows 11 to 10 + XMax, so the input list must start at row 11 with no
                     ' blank rows inside it, or later entries are skipped.
-                    XMax = CInt(ExcelApp.WorksheetFunction.CountA(MySheet1.Range(StringLookup.StringTable.GetString(2888))))
+                    XMax = ExcelApp.WorksheetFunction.CountA(MySheet1.Range(StringLookup.StringTable.GetString(2888)))
 
                     转点序号 = 1
                     ' Input row 10 + KKK holds the name or station in column 11, the offset in
